@@ -19,7 +19,7 @@ Module PilBox
 
     Sub Main(ByVal args As String())
         Dim words As String()
-        Dim r, n, count As Integer
+        Dim frame, r, n, count As Integer
 
         portIn = New FileStream(args(0), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         portOut = New FileStream(args(0), FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
@@ -31,9 +31,10 @@ Module PilBox
         While line IsNot Nothing
             words = line.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             If words.Length > 0 Then
+                frame = Convert.ToInt32(words(0), 16)
                 count = If(words.Length > 1, CInt(words(1)), 0)
-                r = Exchange(Convert.ToInt32(words(0), 16))
-                If (Convert.ToInt32(words(0), 16) And &H7FC) = &H560 Then ' SDA SST SDI SAI
+                r = Exchange(frame)
+                If (frame And &H7FC) = &H560 Then ' SDA SST SDI SAI
                     n = 0
                     While r >= 0 AndAlso (r And &H400) = 0
                         n += 1
@@ -52,11 +53,12 @@ Module PilBox
     ' Sends a frame round the loop and prints it beside the frame that came back (-1 for none).
     Private Function Exchange(ByVal frame As Integer) As Integer
         Dim r As Integer
+        Dim h As Integer = &H20 Or ((frame >> 6) And &H1E)
         SyncLock portOut
             waiting = True
-            If (&H20 Or ((frame >> 6) And &H1E)) <> lasth Then
-                lasth = &H20 Or ((frame >> 6) And &H1E)
-                portOut.WriteByte(lasth)
+            If h <> lasth Then
+                lasth = h
+                portOut.WriteByte(h)
             End If
             portOut.WriteByte(&H80 Or (frame And &H7F))
             portOut.Flush()
