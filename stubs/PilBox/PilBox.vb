@@ -40,9 +40,10 @@ Module PilBox
                         n += 1
                         If n = count Then
                             Exchange(NRD)
+                            Exchange(r)
+                            Exit While
                         End If
                         r = Exchange(r)
-                        If n = count Then Exit While
                     End While
                 End If
             End If
