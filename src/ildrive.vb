@@ -102,12 +102,12 @@ Module ildrive
         For m As Integer = 0 To &HFF
             buf2(m) = 255
         Next
-        ' Create truncates an existing file. 128 records of 256 bytes of &HFF are written, 32768
+        ' Create truncates an existing file. nbe records of 256 bytes of &HFF are written, 655360
         ' bytes in all. buf2 has 257 elements, but only the first 256 are used.
         With New System.IO.FileStream(hdiscfile, System.IO.FileMode.Create)
             Try
                 .Seek(0, System.IO.SeekOrigin.Begin)
-                For m As Integer = 0 To &H7F
+                For m As Integer = 0 To nbe - 1
                     .Write(buf2, 0, &H100)
                 Next
             Catch

@@ -92,7 +92,7 @@ Public Class DeviceTests
         Send(&H422, &H4A4, 0, 1, &H43F, &H442, &H4C2)
         Assert.Equal("ABC", Text(Talk(&H560, 3)))
         Dim data As Byte() = File.ReadAllBytes(lif)
-        Assert.Equal(128 * 256, data.Length)
+        Assert.Equal(&HA00 * 256, data.Length)
         Assert.Equal(New Byte() {&HFF, &H41, &H42, &H43}, data.Skip(255).Take(4).ToArray())
     End Sub
 
