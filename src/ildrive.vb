@@ -328,14 +328,14 @@ Module ildrive
     '*****************************************************************
     '*        Traite commandes ill
     Private Function traite_cmd(ByVal frame As Integer) As Integer
-        Dim tf2 As Integer
+        Dim sc As Integer
 
 
-        tf2 = frame And &HFF
+        sc = frame And &HFF
 
-        Select Case (tf2 >> 5)
+        Select Case (sc >> 5)
             Case 0
-                Select Case tf2
+                Select Case sc
                     Case 4 '4  ' CTO Clear Type Output
                         If (fetat And &H80) Then  ' display output
                             clrdrv()
@@ -344,17 +344,17 @@ Module ildrive
                         clrdrv()
                 End Select
             Case 1 ' LAD 
-                tf2 = tf2 And &H1F
-                If (tf2 = &H1F) Then ' UNL
+                sc = sc And &H1F
+                If (sc = &H1F) Then ' UNL
                     If ((fetat And &H40) = 0) Then
                         fetat = 0 ' not sure of this line
                     End If
-                ElseIf (tf2 = (adr And &H1F)) Then ' listen
+                ElseIf (sc = (adr And &H1F)) Then ' listen
                     fetat = &H80
                 End If
             Case 2 ' TAD 
-                tf2 = tf2 And &H1F
-                If (tf2 = (adr And &H1F)) Then ' talk addr
+                sc = sc And &H1F
+                If (sc = (adr And &H1F)) Then ' talk addr
                     fetat = &H40
                 Else
                     If ((fetat And &H40) <> 0) Then
@@ -362,8 +362,8 @@ Module ildrive
                     End If
                 End If
             Case 4 ' sec addr
-                tf2 = tf2 And &H1F
-                Select Case tf2
+                sc = sc And &H1F
+                Select Case sc
                     Case AID ' enable device ESL/PPE
                         fetat = 0
                     Case &H1A ' enable device ESE
@@ -371,12 +371,12 @@ Module ildrive
                 End Select
             Case 5 ' Secondary addresses (SDC)
                        '       device listen, condition enable (SDC,ESE)
-                tf2 = tf2 And &H1F
+                sc = sc And &H1F
                 ' DDL commands are taken only while listening and not talking. devl is stored for
                 ' every value, but indata acts only on 0 to 4 and 6.
                 If ((fetat And &HC0) = &H80) Then
-                    devl = tf2
-                    Select Case tf2
+                    devl = sc
+                    Select Case sc
                         Case 1
                             flpwr = 0   ' LOBA
                         Case 2 ' PPOL (parallel poll)
@@ -410,12 +410,12 @@ Module ildrive
                 End If
             Case 6 'Condition enable device A encours d'execution
                 'Condition Enable DEVice Dependent
-                tf2 = tf2 And &H1F
+                sc = sc And &H1F
                 ' DDT commands need the talk bit. ptout restarts each multi-byte reply.
                 If ((fetat And &H40) = &H40) Then
-                    devt = tf2
+                    devt = sc
                     ptout = 0
-                    Select Case tf2
+                    Select Case sc
                         Case 0 'DIPO Dimensionnement
                             flpwr = 0
                         Case 2 'Dimensionnement du lecteur
