@@ -137,7 +137,7 @@ Module ildisp
                     fvideo = &HC0 '192
                 End If
             End If
-        ElseIf (rdy < (158 And &HFF)) Then
+        ElseIf (rdy < 158) Then
             If ((adr And &H80) = 0) Then
                 adr = rdy
                 frame = frame + &H1

@@ -467,7 +467,7 @@ Module ildrive
                     fetat = &HC1
                 End If
             End If
-        ElseIf (rdy < (158 And &HFF)) Then
+        ElseIf (rdy < 158) Then
             ' Same auto-address rule as the display. Since the display is asked first, the drive
             ' normally gets the address after it.
             If ((adr And &H80) = 0) Then
