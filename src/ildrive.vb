@@ -364,7 +364,7 @@ Module ildrive
             Case 4 ' sec addr
                 sc = sc And &H1F
                 Select Case sc
-                    Case AID ' enable device ESL/PPE
+                    Case &H10 ' enable device ESL/PPE
                         fetat = 0
                     Case &H1A ' enable device ESE
                         adr = DEFADDR
